@@ -1,0 +1,5 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
+Partial Class ctlRollover
+    Inherits System.Windows.Forms.PictureBox
+
+End Class

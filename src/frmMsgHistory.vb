@@ -1,0 +1,89 @@
+Public Class frmMsgHistory
+
+  Sub New()
+
+    ' This call is required by the Windows Form Designer.
+    InitializeComponent()
+
+    ' Add any initialization after the InitializeComponent() call. 
+
+  End Sub
+
+  Public Function GetInstance() As frmMsgHistory
+    On Error GoTo ErrorHandler
+    GoTo Finally_Exit
+ErrorHandler:
+    DealError(Err.Description & "  @  frmMsgHistory.GetInstance")
+    Resume Next
+Finally_Exit:
+
+    Static sForm As New frmMsgHistory()
+    Return sForm
+  End Function
+
+  Private Sub frmMsgHistory_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
+    On Error GoTo ErrorHandler
+    GoTo Finally_Exit
+ErrorHandler:
+    DealError(Err.Description & "  @  frmMsgHistory.Load")
+    Resume Next
+Finally_Exit:
+    RestoreLocation(Me)
+    Translate(Me)
+    Me.Text = QT("Messaging", False, "", "")
+    Dim bm = CType(libBranding.GetBrandingImage("TrayMenu_Messaging"), Bitmap)
+    If bm IsNot Nothing Then Me.FormIcon = bm
+
+    Translate(Me)
+    History.Initialize(gDevice)
+  End Sub
+
+  Private Sub frmMsgHistory_FormClosed(sender As System.Object, e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+    On Error GoTo ErrorHandler
+    GoTo Finally_Exit
+ErrorHandler:
+    DealError(Err.Description & "  @  frmMsgHistory.FormClosed")
+    Resume Next
+Finally_Exit:
+    ' Pairs with RestoreLocation in Load.
+    SaveLocation(Me)
+    History.Dispose()
+  End Sub
+
+  Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
+    On Error GoTo ErrorHandler
+    GoTo Finally_Exit
+ErrorHandler:
+    DealError(Err.Description & "  @  frmMsgHistory.btnCancel_Click")
+    Resume Next
+Finally_Exit:
+    Me.Close()
+  End Sub
+
+  Private Delegate Sub Delegate_History_DoAction(ByVal sAction As String, ByVal xValues As UCClient.dbPacket)
+  Private Sub History_DoAction3(ByVal sAction As String, ByVal xValues As UCClient.dbPacket) Handles History.DoAction
+    On Error GoTo ErrorHandler
+    GoTo Finally_Exit
+ErrorHandler:
+    DealError(Err.Description & "  @  frmMsgHistory.History3_DoAction")
+    Resume Next
+Finally_Exit:
+
+    ' The event may arrive off the UI thread. BeginInvoke reposts the same call to the UI thread
+    ' without waiting for it.
+    If Me.InvokeRequired Then
+      BeginInvoke(New Delegate_History_DoAction(AddressOf History_DoAction3), New Object() {sAction, xValues})
+    Else
+      ' Every action opens a new chat, whatever sAction says.
+      Dim frm As New frmChat
+      ' Setting TopMost on then off brings the chat to the front without pinning it above other
+      ' windows.
+      frm.TopMost = True
+      frm.Show()
+      ' Initialize runs after Show, so it follows the chat form's Load.
+      frm.Initialize(xValues)
+      frm.TopMost = False
+    End If
+  End Sub
+
+End Class
