@@ -6,7 +6,7 @@ Imports System.Runtime.InteropServices
 ''' Desktop Bar.
 ''' </summary>
 Public Class AppBarForm
-    Inherits Form
+    Inherits UCClientUI.Forms.DockableForm
 
     ''' <summary>
     ''' The order gives the Win32 ABM_ values 0 to 10; members are cast and passed directly to

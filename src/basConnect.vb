@@ -80,7 +80,7 @@ ErrorHandler:
 #End Region
 
 #Region "DoAction"
-    Sub DoAction(sAction As String, xValues As dbPacket) Handles gTrayMenu.DoAction
+    Sub DoAction(sAction As String, Optional xValues As dbPacket = Nothing) Handles gTrayMenu.DoAction
         On Error GoTo ErrorHandler
 
         Dim sCommand As String = UCase$(Left$(sAction, InStr(sAction & "(", "(") - 1))
@@ -903,7 +903,7 @@ ErrorHandler:
         Dim nCount As Integer
 
         Do While Len(sText) > 0
-            sKey = Trim(Replace(Mid$(sText, 2, InStr(sText & ":", ":") - 2), Chr$(34), "")) 'word before :
+            sKey = Trim(Replace(Mid$(sText, 2, InStr(sText & ":", ":") - 2), Chr(34), "")) 'word before :
             sText = Mid$(sText, InStr(sText & ":", ":") + 1) 'remove {?id: then we have either { or [ or "xxx" after :
 
             If Left$(sText, 1) = "{" Then 'what is opening curly? an object {
@@ -950,11 +950,11 @@ ErrorHandler:
                 Dim nIndex As Integer = 1
                 Dim sValue2 As String = ""
                 Dim sFind As String = Left$(sValue, 1)
-                Dim sFind2 As String = IIf(sFind = "{", "}", Chr$(34))
+                Dim sFind2 As String = IIf(sFind = "{", "}", Chr(34))
                 Do While Len(sValue) > 0 And nIndex <= 500
                     If Left$(sValue, 1) = sFind Then
                         nCount = nCount + 1
-                        If sFind = Chr$(34) Then sFind = "###" 'use a char that wont be found
+                        If sFind = Chr(34) Then sFind = "###" 'use a char that wont be found
                     ElseIf Left$(sValue, 1) = sFind2 Then
                         nCount = nCount - 1
                     End If
@@ -973,7 +973,7 @@ ErrorHandler:
                 xEvent.Value(sParent & sIndex) = sKey
             Else
                 hPos = Math.Min(InStr(sText & ",", ","), InStr(sText & "}", "}")) 'find end, either , or } whichever is encountered first
-                sValue = Trim(Replace(Left$(sText, hPos - 1), Chr$(34), "")) 'xxx"
+                sValue = Trim(Replace(Left$(sText, hPos - 1), Chr(34), "")) 'xxx"
                 sText = Mid$(sText, InStr(sText & ",", ",") + 1) 'remove xxx"
 
                 If xEvent.HasValue(sParent & "\" & sKey & sIndex) Then sIndex = IIf(Val(sIndex) = 0, "2", Val(sIndex) + 1 & "")

@@ -41,7 +41,7 @@ Finally_Exit:
 
     ' In client mode navigation is hidden, except for the two partner ids below, which keep the
     ' branding value.
-    If GetSetting(gDeviceMode & "\Mode", "") = "CLIENT" Then
+    If Common.GetSetting(gDeviceMode & "\Mode", "") = "CLIENT" Then
       If UCase(libBranding.GetBrandingText("PartnerId", "")) = "TELVITIX" Then
         Exit Sub
       End If

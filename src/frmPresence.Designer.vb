@@ -2,7 +2,7 @@ Imports System.Windows.Forms
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmPresence
-    Inherits UCClientUI.Forms.DockableForm
+    Inherits AppBarForm
 
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

@@ -7,7 +7,7 @@ Imports UCClientUI.Forms
 Imports UCClientUI.Popups
 
 Public Class frmPresence
-    Inherits DockableForm
+    Inherits AppBarForm
     Dim Presence As UserControl
     Dim OldStyling As Boolean = False
 
