@@ -965,6 +965,7 @@ ErrorHandler:
                         Call Delete_ParseJson(sValue2, sParent & "\" & sKey & nIndex, xEvent)
                         sValue2 = ""
                         If Left$(sValue, 1) = "," Then sValue = Mid$(sValue, 2)
+                        If sFind = "###" Then sFind = Chr(34) 'the next element opens with a quote again
                         nIndex = nIndex + 1
                     End If
                 Loop
