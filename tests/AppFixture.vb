@@ -8,6 +8,8 @@ Imports System.Threading
 ''' The tests' steps run on that thread, where the program's default forms live.
 ''' </summary>
 Public Class AppFixture
+    Implements IDisposable
+
     Public Shared FirstRunOpenedConfiguration As Boolean
 
     Public Sub New()
@@ -21,6 +23,14 @@ Public Class AppFixture
         WaitUntil(Function() OpenForm(Of UCClientUI.frmConfiguration)() Is Nothing)
     End Sub
 
+    ''' <summary>Takes the tray icon down and ends the program's thread before the test domain unloads.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Ui(Sub()
+               Connect.basConnect.gTrayMenu.TrayIcon.Dispose()
+               Application.ExitThread()
+           End Sub)
+    End Sub
+
     Public Shared Function Ui(Of T)(f As Func(Of T)) As T
         Return Connect.ClientApp.gfrmSplash.Invoke(f)
     End Function
@@ -29,7 +39,7 @@ Public Class AppFixture
         Connect.ClientApp.gfrmSplash.Invoke(a)
     End Sub
 
-    Public Shared Sub DoAction(sAction As String, Optional xValues As dbPacket = Nothing)
+    Public Shared Sub Act(sAction As String, Optional xValues As dbPacket = Nothing)
         Ui(Sub() Connect.basConnect.DoAction(sAction, xValues))
     End Sub
 

@@ -158,7 +158,7 @@ Namespace UCClient
         Public Function SendDTMF(sId As String, sDigits As String) As dbResult
             Log("SendDTMF", sId, sDigits)
             Dim xConnection As Connection = FindConnection(sId)
-            Return Update(xConnection, "Dtmf", If(xConnection?.Value("Dtmf"), "") & sDigits)
+            Return Update(xConnection, "Dtmf", If(xConnection?.Value("Dtmf"), "") & DigitsOnly(sDigits, True))
         End Function
 
         ''' <summary>Transfers the call to sNumber, which ends it here.</summary>

@@ -251,7 +251,7 @@ Namespace UCClientUI
 
         Public Sub ConnectionCommand(sCommand As String)
             Dim sName As String = UCase(Strings.Left(sCommand, InStr(sCommand & "(", "(") - 1))
-            Dim sNumber As String = Split(Mid(sCommand, InStr(sCommand & "(", "(") + 1).TrimEnd(")"c), ",")(0)
+            Dim sNumber As String = Split(Mid(sCommand, InStr(sCommand & "(", "(") + 1), ",")(0).TrimEnd(")"c)
             Dim sId As String = GetParam(sCommand, "ConnectionId")
             If Len(sId) = 0 Then sId = "*"
             Select Case sName
