@@ -76,7 +76,7 @@ Public Class AppFixture
     End Sub
 
     Public Shared Function Rows(oList As ListView) As List(Of String)
-        Return Ui(Function() oList.Items.Cast(Of ListViewItem).Select(Function(r) r.Text).ToList())
+        Return Ui(Function() oList.Items.Cast(Of ListViewItem).Select(Function(r) String.Join("|", r.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(c) c.Text))).ToList())
     End Function
 
     ''' <summary>What the program writes to the console while a step runs.</summary>
