@@ -43,6 +43,14 @@ Public Class AppFixture
         Ui(Sub() Connect.basConnect.DoAction(sAction, xValues))
     End Sub
 
+    Public Shared Sub HangUpAll()
+        Ui(Sub()
+               Do While Len(Connect.ClientApp.gDevice.ActiveConnectionId) > 0
+                   Connect.ClientApp.gDevice.Hangup("*")
+               Loop
+           End Sub)
+    End Sub
+
     Public Shared Function WaitUntil(f As Func(Of Boolean)) As Boolean
         Dim dEnd As Date = Now.AddSeconds(20)
         Do Until f()

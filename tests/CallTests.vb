@@ -5,11 +5,7 @@ Imports Connect.Tests.AppFixture
 <Collection("App")>
 Public Class CallTests
     Public Sub New()
-        Ui(Sub()
-               Do While Len(ClientApp.gDevice.ActiveConnectionId) > 0
-                   ClientApp.gDevice.Hangup("*")
-               Loop
-           End Sub)
+        HangUpAll()
     End Sub
 
     Private Shared Function LastCall() As Connection
