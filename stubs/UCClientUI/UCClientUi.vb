@@ -62,6 +62,7 @@ Namespace UCClientUI
         ''' the settings with the device entry (Devices) and answers True.
         ''' </summary>
         Public Function Configure(sCaption As String, bSilent As Boolean) As Boolean
+            DiagnosticsOutput("Configuration: " & sCaption & If(bSilent, " (silent)", ""))
             Using frm As New frmConfiguration
                 frm.Text = sCaption
                 If Not bSilent AndAlso frm.ShowDialog() <> DialogResult.OK Then Return False

@@ -1,0 +1,60 @@
+Imports System.IO
+Imports Connect
+Imports Connect.Tests.AppFixture
+
+''' <summary>Configuration and window places, in this process.</summary>
+<Collection("App")>
+Public Class ConfigTests
+    Private Shared Function OpenConfiguration(a As Action) As UCClientUI.frmConfiguration
+        a()
+        WaitUntil(Function() OpenForm(Of UCClientUI.frmConfiguration)() IsNot Nothing)
+        Return OpenForm(Of UCClientUI.frmConfiguration)()
+    End Function
+
+    <Fact>
+    Public Sub SavedConfigurationIsKeptAndTheTrayMenuReflectsIt()
+        Assert.True(File.ReadAllText(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Go Communicator", "Settings.xml")).Contains("<Devices>"))
+
+        Dim frm = OpenConfiguration(Sub() Ui(Sub() basConnect.gTrayMenu.TrayIcon.ContextMenuStrip.Items.Cast(Of ToolStripItem).First(Function(i) i.Text = "Configuration").PerformClick()))
+        Assert.Equal("CLOSE", Find(Of ComboBox)(frm, "cmbCloseAction").Text)
+        Ui(Sub()
+               Find(Of ComboBox)(frm, "cmbCloseAction").Text = "HIDE"
+               Find(Of CheckBox)(frm, "chkPreview").Checked = True
+           End Sub)
+        Click(frm, "btnSave")
+        WaitUntil(Function() OpenForm(Of UCClientUI.frmConfiguration)() Is Nothing)
+        Assert.Equal("HIDE", Ui(Function() Common.GetSetting("User\Interface\CloseAction")))
+        Assert.True(Ui(Function() basConnect.gTrayMenu.PreviewCalls))
+
+        frm = OpenConfiguration(Sub() Act("Settings"))
+        Assert.Equal("HIDE", Find(Of ComboBox)(frm, "cmbCloseAction").Text)
+        Ui(Sub()
+               Find(Of ComboBox)(frm, "cmbCloseAction").Text = "CLOSE"
+               Find(Of CheckBox)(frm, "chkPreview").Checked = False
+           End Sub)
+        Click(frm, "btnSave")
+        WaitUntil(Function() OpenForm(Of UCClientUI.frmConfiguration)() Is Nothing)
+    End Sub
+
+    <Fact>
+    Public Sub VersionUpgradeOpensTheConfigurationAndCancelKeepsTheSettings()
+        Dim frm = OpenConfiguration(Sub() Act("#VersionUpgrade"))
+        Ui(Sub() Find(Of ComboBox)(frm, "cmbMode").Text = "CLIENT")
+        Click(frm, "btnCancel")
+        WaitUntil(Function() OpenForm(Of UCClientUI.frmConfiguration)() Is Nothing)
+        Assert.Equal("CRM", Ui(Function() Common.GetSetting("Machine\Mode")))
+    End Sub
+
+    <Fact>
+    Public Sub AWindowOpensWhereItWasClosed()
+        Act("Contacts()")
+        Ui(Sub() OpenForm(Of frmAB)().Bounds = New Rectangle(123, 77, 560, 400))
+        Ui(Sub() OpenForm(Of frmAB)().Close())
+        Ui(Sub() Connect.My.MySettings.Default.Reload())
+        Assert.Equal(New Point(123, 77), Ui(Function() Connect.My.MySettings.Default.LocationAB))
+        Assert.Equal(New Size(560, 400), Ui(Function() Connect.My.MySettings.Default.SizeAB))
+
+        Act("Contacts()")
+        Assert.Equal(New Rectangle(123, 77, 560, 400), Ui(Function() OpenForm(Of frmAB)().Bounds))
+    End Sub
+End Class
