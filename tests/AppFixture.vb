@@ -107,6 +107,7 @@ Public Class AppFixture
         Dim oRequest As HttpWebRequest = WebRequest.Create("https://127.0.0.1:21049" & sPath)
         oRequest.Host = "localhost.phonevendor.example:21049"
         oRequest.Method = sMethod
+        oRequest.KeepAlive = False
         oRequest.Headers("Origin") = "https://crm.example"
         If sJson IsNot Nothing Then
             oRequest.ContentType = "application/json"
