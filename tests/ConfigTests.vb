@@ -11,29 +11,28 @@ Public Class ConfigTests
         Return OpenForm(Of UCClientUI.frmConfiguration)()
     End Function
 
+    Private Shared Sub Save(frm As UCClientUI.frmConfiguration, sCloseAction As String, bPreview As Boolean)
+        Ui(Sub()
+               Find(Of ComboBox)(frm, "cmbCloseAction").Text = sCloseAction
+               Find(Of CheckBox)(frm, "chkPreview").Checked = bPreview
+           End Sub)
+        Click(frm, "btnSave")
+        WaitUntil(Function() OpenForm(Of UCClientUI.frmConfiguration)() Is Nothing)
+    End Sub
+
     <Fact>
     Public Sub SavedConfigurationIsKeptAndTheTrayMenuReflectsIt()
         Assert.True(File.ReadAllText(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Go Communicator", "Settings.xml")).Contains("<Devices>"))
 
         Dim frm = OpenConfiguration(Sub() Ui(Sub() basConnect.gTrayMenu.TrayIcon.ContextMenuStrip.Items.Cast(Of ToolStripItem).First(Function(i) i.Text = "Configuration").PerformClick()))
         Assert.Equal("CLOSE", Find(Of ComboBox)(frm, "cmbCloseAction").Text)
-        Ui(Sub()
-               Find(Of ComboBox)(frm, "cmbCloseAction").Text = "HIDE"
-               Find(Of CheckBox)(frm, "chkPreview").Checked = True
-           End Sub)
-        Click(frm, "btnSave")
-        WaitUntil(Function() OpenForm(Of UCClientUI.frmConfiguration)() Is Nothing)
+        Save(frm, "HIDE", True)
         Assert.Equal("HIDE", Ui(Function() Common.GetSetting("User\Interface\CloseAction")))
         Assert.True(Ui(Function() basConnect.gTrayMenu.PreviewCalls))
 
         frm = OpenConfiguration(Sub() Act("Settings"))
         Assert.Equal("HIDE", Find(Of ComboBox)(frm, "cmbCloseAction").Text)
-        Ui(Sub()
-               Find(Of ComboBox)(frm, "cmbCloseAction").Text = "CLOSE"
-               Find(Of CheckBox)(frm, "chkPreview").Checked = False
-           End Sub)
-        Click(frm, "btnSave")
-        WaitUntil(Function() OpenForm(Of UCClientUI.frmConfiguration)() Is Nothing)
+        Save(frm, "CLOSE", False)
     End Sub
 
     <Fact>

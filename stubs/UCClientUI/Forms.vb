@@ -3,19 +3,13 @@ Namespace UCClientUI
 
     ''' <summary>A form whose content lies on the panel bfClient.</summary>
     Public Class BaseForm
-        Inherits Form
+        Inherits Forms.DockableForm
 
         Protected Friend WithEvents bfClient As New Panel With {.Name = "bfClient", .Dock = DockStyle.Fill}
 
         Public Sub New()
             Controls.Add(bfClient)
         End Sub
-
-        Public WriteOnly Property FormIcon As Bitmap
-            Set(value As Bitmap)
-                Icon = Icon.FromHandle(value.GetHicon())
-            End Set
-        End Property
     End Class
 
 End Namespace
