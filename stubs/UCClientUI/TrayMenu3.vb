@@ -39,7 +39,7 @@ Namespace UCClientUI
         End Sub
 
         Private Function AddItem(oMenu As ToolStripItemCollection, sText As String, sAction As String) As ToolStripMenuItem
-            Dim oItem As New ToolStripMenuItem(sText) With {.Tag = sAction}
+            Dim oItem As New ToolStripMenuItem(sText)
             If Len(sAction) > 0 Then AddHandler oItem.Click, Sub() RaiseEvent DoAction(sAction, Nothing)
             oMenu.Add(oItem)
             Return oItem
