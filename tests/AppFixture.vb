@@ -20,7 +20,7 @@ Public Class AppFixture
         WaitUntil(Function() Connect.ClientApp.gfrmSplash IsNot Nothing AndAlso Connect.ClientApp.gfrmSplash.IsHandleCreated)
         FirstRunOpenedConfiguration = WaitUntil(Function() OpenForm(Of UCClientUI.frmConfiguration)() IsNot Nothing)
         Click(OpenForm(Of UCClientUI.frmConfiguration)(), "btnSave")
-        WaitUntil(Function() OpenForm(Of UCClientUI.frmConfiguration)() Is Nothing)
+        WaitUntil(Function() Ui(Function() xMachineSettings.HasSubPacket("Devices")))
     End Sub
 
     ''' <summary>Takes the tray icon down and ends the program's thread before the test domain unloads.</summary>

@@ -17,7 +17,7 @@ Public Class ConfigTests
                Find(Of CheckBox)(frm, "chkPreview").Checked = bPreview
            End Sub)
         Click(frm, "btnSave")
-        WaitUntil(Function() OpenForm(Of UCClientUI.frmConfiguration)() Is Nothing)
+        WaitUntil(Function() Ui(Function() Common.GetSetting("User\Interface\CloseAction") = sCloseAction AndAlso basConnect.gTrayMenu.PreviewCalls = bPreview))
     End Sub
 
     <Fact>
@@ -40,7 +40,7 @@ Public Class ConfigTests
         Dim frm = OpenConfiguration(Sub() Act("#VersionUpgrade"))
         Ui(Sub() Find(Of ComboBox)(frm, "cmbMode").Text = "CLIENT")
         Click(frm, "btnCancel")
-        WaitUntil(Function() OpenForm(Of UCClientUI.frmConfiguration)() Is Nothing)
+        WaitUntil(Function() frm.IsDisposed)
         Assert.Equal("CRM", Ui(Function() Common.GetSetting("Machine\Mode")))
     End Sub
 
