@@ -36,13 +36,26 @@ Public Class PhoneTests
         Ui(Sub() xUserSettings.Value("Interface\CloseAction") = "CLOSE")
     End Sub
 
+    ''' <summary>Clicks the volume button at the point of the phone window, opens its slider and moves it.</summary>
+    Private Shared Function SetVolumeAt(oPoint As Point, nVolume As Integer) As UCClientUI.ctlVolume
+        Dim oPanel As Control = Find(Of Control)(basConnect.gfrmPhone, "MainPanel")
+        Dim ctl As UCClientUI.ctlVolume = Ui(Function() oPanel.GetChildAtPoint(oPoint))
+        Raise(Ui(Function() ctl.GetChildAtPoint(oPoint - ctl.Location)), "OnClick", EventArgs.Empty)
+        Ui(Sub() Find(Of TrackBar)(ctl, "barVolume").Value = nVolume)
+        Return ctl
+    End Function
+
     <Fact>
-    Public Sub VolumeControlsSetTheDevicesVolumes()
+    Public Sub BothVolumeButtonsOpenTheirSlidersWhichSetTheDevicesVolumes()
         Act("Phone")
-        Ui(Sub() Find(Of UCClientUI.ctlVolume)(basConnect.gfrmPhone, "CtlVolumeMic").Volume = 70)
-        Ui(Sub() Find(Of UCClientUI.ctlVolume)(basConnect.gfrmPhone, "CtlVolumeSpk").Volume = 30)
-        Assert.Equal("70", Ui(Function() ClientApp.gDevice.GetProperty("MicrophoneVolume")))
+        Dim ctlSpk = SetVolumeAt(New Point(370, 270), 30)
+        Assert.Equal("CtlVolumeSpk", ctlSpk.Name)
         Assert.Equal("30", Ui(Function() ClientApp.gDevice.GetProperty("SpeakerVolume")))
+        Dim ctlMic = SetVolumeAt(New Point(330, 270), 70)
+        Assert.Equal("CtlVolumeMic", ctlMic.Name)
+        Assert.Equal("70", Ui(Function() ClientApp.gDevice.GetProperty("MicrophoneVolume")))
+        Assert.False(Ui(Function() ctlSpk.Expanded))
+        Raise(Find(Of Label)(ctlMic, "lblMode"), "OnClick", EventArgs.Empty)
     End Sub
 
     <Fact>

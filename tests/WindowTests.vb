@@ -4,6 +4,10 @@ Imports Connect.Tests.AppFixture
 ''' <summary>Call history, messaging, chat and presence windows.</summary>
 <Collection("App")>
 Public Class WindowTests
+    Public Sub New()
+        HangUpAll()
+    End Sub
+
     Private Shared Function LastChat() As frmChat
         Return Ui(Function() Application.OpenForms.OfType(Of frmChat)().Last())
     End Function
@@ -62,9 +66,8 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Public Sub PresenceShowsOwnStatusAndTheSearchedContactsAndARowDials()
-        HangUpAll()
-        Act("Presence(smith)")
+    Public Sub PresenceItemShowsOwnStatusAndEveryContactASearchNarrowsThemAndARowDials()
+        Ui(Sub() basConnect.gTrayMenu.TrayIcon.ContextMenuStrip.Items.Cast(Of ToolStripItem).First(Function(i) i.Text = "Presence").PerformClick())
         Dim frm As frmPresence = OpenForm(Of frmPresence)()
         Assert.Equal("Go Phone", Find(Of Label)(frm, "lblName").Text)
         Act("SetProfile(AWAY)")
@@ -72,6 +75,8 @@ Public Class WindowTests
         Act("SetProfile(AVAI)")
 
         Dim oList As ListView = Find(Of UCClientUI.PresenceList3)(frm, "PresenceList3").Items
+        Assert.Contains("Mary Jones|Busy|+44 161 496 0001", Rows(oList))
+        Act("Presence(smith)")
         Assert.Equal({"John Smith|Available|+44 20 7946 0000, 07700 900123", "Peter Smithson|Away|07700 900456"}, Rows(oList))
         OpenRow(oList, 1)
         Assert.Equal("07700 900456", Ui(Function() ClientApp.gDevice.Calls.Last()("Number")))

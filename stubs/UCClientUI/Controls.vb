@@ -140,9 +140,10 @@ Namespace UCClientUI
             InitSearch(m_Search)
         End Sub
 
+        ''' <summary>A plain term narrows the list; parameters (K=V joined by ||) name the window, not contacts.</summary>
         Public Sub InitSearch(sSearchTerm As String)
-            m_Search = sSearchTerm
-            If m_Device IsNot Nothing Then Fill(m_Device.Search("Contact", New dbFilter("Who", sSearchTerm)).Entities)
+            m_Search = If(InStr(sSearchTerm, "=") > 0, "", sSearchTerm)
+            If m_Device IsNot Nothing Then Fill(m_Device.Search("Contact", New dbFilter("Who", m_Search)).Entities)
         End Sub
 
         Protected Overrides Sub OnOpen(xContact As dbPacket)
@@ -288,17 +289,19 @@ Namespace UCClientUI
         End Sub
     End Class
 
-    ''' <summary>A volume: the mode's button opens a slider.</summary>
+    ''' <summary>A volume: the mode's button opens a slider. Collapsed, the control is only as wide as its button.</summary>
     Public Class ctlVolume
         Inherits UserControl
 
         Public Event ExpandedChanged(bExpanded As Boolean)
         Public Event VolumeChanged(sMode As String, iNewVolume As Integer)
+        Private Const ButtonWidth As Integer = 30
         Private ReadOnly barVolume As New TrackBar With {.Name = "barVolume", .Maximum = 100, .AutoSize = False, .TickStyle = TickStyle.None, .Dock = DockStyle.Fill, .Visible = False}
-        Private ReadOnly lblMode As New Label With {.Name = "lblMode", .Dock = DockStyle.Left, .Width = 30}
+        Private ReadOnly lblMode As New Label With {.Name = "lblMode", .Dock = DockStyle.Left, .Width = ButtonWidth}
         Private m_Mode As String = ""
         Private m_Loading As Boolean = False
         Private m_Expanded As Boolean = False
+        Private m_FullWidth As Integer = ButtonWidth
 
         Public Sub New()
             Controls.AddRange({barVolume, lblMode})
@@ -322,9 +325,16 @@ Namespace UCClientUI
                 If value = m_Expanded Then Exit Property
                 m_Expanded = value
                 barVolume.Visible = value
+                Width = m_FullWidth
                 RaiseEvent ExpandedChanged(value)
             End Set
         End Property
+
+        ''' <summary>Keeps the width it is given for the open slider.</summary>
+        Protected Overrides Sub SetBoundsCore(x As Integer, y As Integer, width As Integer, height As Integer, specified As BoundsSpecified)
+            If width > ButtonWidth Then m_FullWidth = width
+            MyBase.SetBoundsCore(x, y, If(m_Expanded, m_FullWidth, ButtonWidth), height, specified)
+        End Sub
 
         Public Property Volume As Integer
             Get

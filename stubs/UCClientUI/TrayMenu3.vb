@@ -45,8 +45,13 @@ Namespace UCClientUI
             Return oItem
         End Function
 
+        ''' <summary>Called from another thread (a quit from the Contacts API), the icon is hidden on the UI thread that made it.</summary>
         Public Sub HideTrayIcon()
-            TrayIcon.Visible = False
+            If gInvokeForm IsNot Nothing AndAlso gInvokeForm.InvokeRequired Then
+                gInvokeForm.Invoke(New Action(AddressOf HideTrayIcon))
+            Else
+                TrayIcon.Visible = False
+            End If
         End Sub
 
         Public Sub ResetHelp(nHint As Integer)
