@@ -316,7 +316,7 @@ AppBarSetError:
             .uCallbackMessage = m_Callback
             Win32.SHAppBarMessage(msg, ABD)
         End With
-        m_Created = False
+        If msg = CUInt(AppBarMessages.Remove) Then m_Created = False
         Exit Sub
 
 AppBarMessageError:

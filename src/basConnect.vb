@@ -68,8 +68,8 @@ Module basConnect
 
         Dim bmp As Bitmap = GetBrandingImage("TrayIcon")
         If Not bmp Is Nothing Then gTrayMenu.MasterIcon = Icon.FromHandle(bmp.GetHicon())
-        gTrayMenu.PreviewCalls = IsTrue(GetSetting("User\Interface\Preview"))
-        gTrayMenu.SupportDtmf = IsTrue(xCapabilities.Value("Dtmf", "1"))
+        If Not isHostedByCore Then gTrayMenu.PreviewCalls = IsTrue(GetSetting("User\Interface\Preview"))
+        If Not isHostedByCore Then gTrayMenu.SupportDtmf = IsTrue(xCapabilities.Value("Dtmf", "1"))
         gTrayMenu.Initialize(gAppDisplayName, xValues, UCClientUI.UCClientUi.Device)
         Exit Sub
 
@@ -437,6 +437,8 @@ ErrorHandler:
 
 #Region "Http"
     Dim lHttp As HttpListener
+    ' Only pages of the CRM and of this listener may read the answers
+    Private ReadOnly TrustedOrigins As String() = {"https://crm-trial.example", "https://localhost.phonevendor.example:21049"}
 
     Public Sub InitHttp()
         On Error GoTo ErrorHandler
@@ -501,7 +503,7 @@ ErrorHandler:
             If Request.HttpMethod = "OPTIONS" Then
                 Dim Output As Stream
                 Console.WriteLine("Options: " & sReq)
-                Response.AppendHeader("Access-Control-Allow-Origin", Request.Headers("Origin"))
+                If TrustedOrigins.Contains(Request.Headers("Origin")) Then Response.AppendHeader("Access-Control-Allow-Origin", Request.Headers("Origin"))
                 Response.AppendHeader("Access-Control-Allow-Headers", "content-type, x-access-token, x-refresh-token, x-domain")
                 Response.AppendHeader("Access-Control-Allow-Methods", "GET, POST, PUT, DELETE, OPTIONS, HEAD")
                 Response.AppendHeader("Access-Control-Allow-Credentials", "true")
@@ -519,7 +521,7 @@ ErrorHandler:
             End If
         End If
 
-        Response.AddHeader("Access-Control-Allow-Origin", Request.Headers("Origin"))
+        If TrustedOrigins.Contains(Request.Headers("Origin")) Then Response.AddHeader("Access-Control-Allow-Origin", Request.Headers("Origin"))
         Response.AddHeader("Access-Control-Allow-Headers", "content-type, x-access-token, x-refresh-token, x-domain, x-requested-with")
         Response.AddHeader("Access-Control-Allow-Credentials", "true")
         Response.ContentLength64 = lResource.Length
@@ -558,7 +560,9 @@ ErrorHandler:
             Next
 
             ' If needed, copy the request body too
-            If (Request.HasEntityBody) Then Request.InputStream.CopyTo(request2.GetRequestStream())
+            If (Request.HasEntityBody) Then
+                Using oRequestStream As Stream = request2.GetRequestStream() : Request.InputStream.CopyTo(oRequestStream) : End Using
+            End If
 
             ' Put the response back to the client
             httpResponse = request2.GetResponse()
@@ -594,12 +598,13 @@ ErrorHandler:
                 responseStream = httpResponse.GetResponseStream()
             End If
         Catch ex As Exception
-            ex = ex
+            DealError(ex.Message & "  @  ProcessHttpRequest2")
         End Try
 
         Try
             If responseStream Is Nothing Then
-                ProcessHttpRequest2 = Nothing
+                Response.StatusCode = HttpStatusCode.BadGateway
+                ProcessHttpRequest2 = New Byte() {}
                 Exit Function
             End If
 
@@ -687,7 +692,7 @@ ErrorHandler:
                         "<div class='result-header'>" & _
                         "<img class='result-arrow-down' src='data:image/png;base64,iVBORw0KGgoAAAANSUhEUgAAAAgAAAAGCAIAAABxZ0isAAAAAXNSR0IArs4c6QAAAARnQU1BAACxjwv8YQUAAAAJcEhZcwAADsMAAA7DAcdvqGQAAAB3SURBVBhXY/iPAzAUNPeWdkws75wER2UdE9OqWhjWbNvTMHFmy9S5bdPmAVHLlDkNE2Zu2H2Q4fPXb6u372maNBsoBERAxuY9h0FGAfHnL99Wb9vdOHFW8+TZW/cdAVvxn+Hfv39A6uPnL+t37t9x8DiE++/fPwBAOm1JTZ6KiwAAAABJRU5ErkJggg=='>" & _
                         "<img class='result-arrow-right' src ='data:image/png;base64,iVBORw0KGgoAAAANSUhEUgAAAAYAAAAICAYAAADaxo44AAAAAXNSR0IArs4c6QAAAARnQU1BAACxjwv8YQUAAAAJcEhZcwAADsIAAA7CARUoSoAAAACSSURBVBhXY/gPBGlVLf837D4IYoLBv3///jMxAIEAHy/Dhas3GLbsPQLiMjAyMjKAJUAMFhZmhvPXbjBs238UZApEAgSYmJiAmJHh3NXrDLsOn0RIwADQeIbvP34gJP4BtYMEtVQVGZysTCESIME/f/4waAIFPeysGfh4uCESv3//YdBRVQYKWjHwcHMCLf/PAADL30J5aZQPyQAAAABJRU5ErkJggg=='>" & _
-                        "<img src='https://localhost.phonevendor.example:21059/v1/sugarCRM/images/" & oABIterator.Id & "'/> " & oABIterator.GetProperty("Name") & "</div>" & _
+                        "<img src='https://localhost.phonevendor.example:21049/v1/sugarCRM/images/" & oABIterator.Id & "'/> " & oABIterator.GetProperty("Name") & "</div>" & _
                         "<div class='hr'></div>" & _
                         "<div class='contact-list'>"
 
@@ -786,9 +791,9 @@ ErrorHandler:
                             If Len(sWeb) > 0 Then
                                 sAction2 = ",{ ""property"": ""launchInBrowser"", ""title"": ""Show web site"", ""type"": ""link"", ""iconClass"": ""externallink"", ""url"": """ & sWeb & """ }"
                             End If
-                            sResponse &= "{""title"":""<img src='https://localhost.phonevendor.example:21059/v1/sugarCRM/images/Ac'/> <b>" & DisplayName(xContact) & "</b>"",""titleMultiline"":true,""titlePopup"":""" & SafeText(DisplayName(xContact)) & " (" & sRoot & ")" & """,""date"":""" & Format(Now.ToUniversalTime(), "yyyy-MM-ddTHH:mm:ss.000Z") & """, "
-                            sResponse &= """snippet"": ""<font size=1><i>Found: " & sItem & "</i></font>"
-                            If xContact.HasValue("Photo") Then sResponse &= "&nbsp;&nbsp;&nbsp;&nbsp;<style>.timelineItem .timelineItemContent .timelineItemDesc .emailDescription { overflow: visible}</style><img style='position: relative; left: -50px; top: 0px' height='48' width=48 src='https://localhost.phonevendor.example:21059/photos/" & xContact.Value("Photo") & "' />"
+                            sResponse &= "{""title"":""<img src='https://localhost.phonevendor.example:21049/v1/sugarCRM/images/Ac'/> <b>" & DisplayName(xContact) & "</b>"",""titleMultiline"":true,""titlePopup"":""" & SafeText(DisplayName(xContact)) & " (" & SafeText(sRoot) & ")" & """,""date"":""" & Format(Now.ToUniversalTime(), "yyyy-MM-ddTHH:mm:ss.000Z") & """, "
+                            sResponse &= """snippet"": ""<font size=1><i>Found: " & SafeText(sItem) & "</i></font>"
+                            If xContact.HasValue("Photo") Then sResponse &= "&nbsp;&nbsp;&nbsp;&nbsp;<style>.timelineItem .timelineItemContent .timelineItemDesc .emailDescription { overflow: visible}</style><img style='position: relative; left: -50px; top: 0px' height='48' width=48 src='https://localhost.phonevendor.example:21049/photos/" & xContact.Value("Photo") & "' />"
                             sResponse &= """, ""url"": """ & sWeb & """, ""actions"": [ "
                             sResponse &= sAction1 & sAction2
                             sResponse &= "], ""type"": ""GoIntegrator"", ""id"": ""DoAction/" & SafeText(xContact.Id) & """ }, "
@@ -799,7 +804,7 @@ ErrorHandler:
                 If Len(xPacket.Value("context\emails")) > 0 Then
                     oFilter = New dbFilter
                     oFilter.Value("Type") = "TEXT"
-                    oFilter.Value("From") = sItem
+                    oFilter.Value("From") = xPacket.Value("context\emails")
                     oResult = Nothing
 
                     ' Get recent interactions
@@ -810,7 +815,7 @@ ErrorHandler:
                                 Dim sWeb2 As String = xMsg.Value("Url")
                                 Dim sAction2 As String = "{ ""property"": ""launchInBrowser"", ""title"": ""Show web site"", ""type"": ""link"", ""iconClass"": ""externallink"", ""url"": """ & sWeb2 & """ }"
 
-                                sResponse &= "{""title"":""<img src='https://localhost.phonevendor.example:21059/v1/sugarCRM/images/Cs'/> <b>" & SafeText(xMsg.Value("Subject")) & "</b>"",""titleMultiline"":true,""titlePopup"":""" & SafeText(xMsg.Value("Subject")) & " (" & sRoot & ")" & """,""date"":""" & Format(CDate(xMsg.Value("Sent")), "yyyy-MM-ddTHH:mm:ss.000Z") & """, "
+                                sResponse &= "{""title"":""<img src='https://localhost.phonevendor.example:21049/v1/sugarCRM/images/Cs'/> <b>" & SafeText(xMsg.Value("Subject")) & "</b>"",""titleMultiline"":true,""titlePopup"":""" & SafeText(xMsg.Value("Subject")) & " (" & SafeText(sRoot) & ")" & """,""date"":""" & Format(CDate(xMsg.Value("Sent")), "yyyy-MM-ddTHH:mm:ss.000Z") & """, "
                                 sResponse &= """snippet"": """ & SafeText(Left(xMsg.Value("Body"), 100)) & """, ""url"": """ & sWeb2 & """, ""actions"": [ "
                                 sResponse &= sAction2
                                 sResponse &= "], ""type"": ""GoIntegrator"", ""id"": """ & SafeText(xMsg.Id) & """ }, "

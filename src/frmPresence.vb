@@ -21,7 +21,7 @@ Public Class frmPresence
         OldStyling = InStr(Command, "-OldStyling", CompareMethod.Text) > 0
         If OldStyling Then
             PresenceList3.Visible = False
-            Presence = Presence
+            Presence = PresenceList2
         Else
             Presence = PresenceList3
             PresenceList2.Visible = False

@@ -161,11 +161,11 @@ EH:
         gConnApiFormat = GetSetting("Machine\ConnectionAPIFormat", "*")
 
 
-        gConnApiDir = Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "Directory", gConnApiDir)
-        gConnApiFile = Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "File", gConnApiFile)
-        gConnApiMode = Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "Mode", gConnApiMode)
-        gConnApiStates = Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "States", gConnApiStates)
-        gConnApiFormat = Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "Format", gConnApiFormat)
+        gConnApiDir = If(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "Directory", gConnApiDir), gConnApiDir)
+        gConnApiFile = If(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "File", gConnApiFile), gConnApiFile)
+        gConnApiMode = If(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "Mode", gConnApiMode), gConnApiMode)
+        gConnApiStates = If(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "States", gConnApiStates), gConnApiStates)
+        gConnApiFormat = If(Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\ConnectionApi", "Format", gConnApiFormat), gConnApiFormat)
 
         If gConnApiStates <> "*" Then gConnApiStates = "," + gConnApiStates + ","
         If Len(gConnApiDir) > 0 Then If Strings.Right(gConnApiDir, 1) <> "\" Then gConnApiDir = gConnApiDir + "\"

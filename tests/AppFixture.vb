@@ -102,13 +102,13 @@ Public Class AppFixture
     End Function
 
     ''' <summary>A request to the integration listener at this machine's port 21049.</summary>
-    Public Shared Function Http(sMethod As String, sPath As String, Optional sJson As String = Nothing) As HttpWebResponse
+    Public Shared Function Http(sMethod As String, sPath As String, Optional sJson As String = Nothing, Optional sOrigin As String = "https://crm-trial.example") As HttpWebResponse
         ServicePointManager.ServerCertificateValidationCallback = Function() True
         Dim oRequest As HttpWebRequest = WebRequest.Create("https://127.0.0.1:21049" & sPath)
         oRequest.Host = "localhost.phonevendor.example:21049"
         oRequest.Method = sMethod
         oRequest.KeepAlive = False
-        oRequest.Headers("Origin") = "https://crm.example"
+        oRequest.Headers("Origin") = sOrigin
         If sJson IsNot Nothing Then
             oRequest.ContentType = "application/json"
             Using oWriter As New StreamWriter(oRequest.GetRequestStream())

@@ -30,6 +30,12 @@ Public Class ConfigTests
         Assert.Equal("HIDE", Ui(Function() Common.GetSetting("User\Interface\CloseAction")))
         Assert.True(Ui(Function() basConnect.gTrayMenu.PreviewCalls))
 
+        ' Hosted by the core, the tray neither previews calls nor sends DTMF, whatever the settings
+        WithBranding("<Branding><Device>DEVCORE</Device></Branding>", Sub() Ui(Sub() basConnect.LoadTray()))
+        Dim bPreviewOrDtmf As Boolean = Ui(Function() basConnect.gTrayMenu.PreviewCalls OrElse basConnect.gTrayMenu.SupportDtmf)
+        Ui(Sub() basConnect.LoadTray())
+        Assert.False(bPreviewOrDtmf)
+
         frm = OpenConfiguration(Sub() Act("Settings"))
         Assert.Equal("HIDE", Find(Of ComboBox)(frm, "cmbCloseAction").Text)
         Save(frm, "CLOSE", False)

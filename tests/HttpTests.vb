@@ -47,6 +47,14 @@ Public Class HttpTests
         Dim xItems As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(HttpText("POST", "/v1/sugarCRM/timeline", "{""context"":{""emails"":""mary.jones@example.org""}}"))
         Assert.Equal({"DoAction/2", "M3"}, xItems("items").Select(Function(i) CStr(i("id"))))
         Assert.Equal("The delivery is on its way.", CStr(xItems("items")(1)("snippet")))
+
+        ' With a number as well, the messages are still those of the email
+        xItems = Newtonsoft.Json.Linq.JObject.Parse(HttpText("POST", "/v1/sugarCRM/timeline", "{""context"":{""phoneNumbers"":""+44 161 496 0001"",""emails"":""mary.jones@example.org""}}"))
+        Assert.Equal({"DoAction/2", "M3"}, xItems("items").Select(Function(i) CStr(i("id"))))
+
+        ' The value found is shown as text
+        xItems = Newtonsoft.Json.Linq.JObject.Parse(HttpText("POST", "/v1/sugarCRM/timeline", "{""context"":{""phoneNumbers"":""+44 161 496 0001 \""Work\""""}}"))
+        Assert.Equal("<font size=1><i>Found: +44 161 496 0001 &quot;Work&quot;</i></font>", CStr(xItems("items")(0)("snippet")))
     End Sub
 
     <Fact>
@@ -70,9 +78,23 @@ Public Class HttpTests
     <Fact>
     Public Sub OptionsAnswersTheCorsHeaders()
         Using oResponse As HttpWebResponse = Http("OPTIONS", "/v1/sugarCRM/context")
-            Assert.Equal("https://crm.example", oResponse.Headers("Access-Control-Allow-Origin"))
+            Assert.Equal("https://crm-trial.example", oResponse.Headers("Access-Control-Allow-Origin"))
             Assert.Equal("GET, POST, PUT, DELETE, OPTIONS, HEAD", oResponse.Headers("Access-Control-Allow-Methods"))
             Assert.Equal("true", oResponse.Headers("Access-Control-Allow-Credentials"))
         End Using
+
+        ' Another site's page may not read the answers
+        Using oResponse As HttpWebResponse = Http("POST", "/v1/sugarCRM/context", "{""context"":{""phoneNumbers"":""+44 20 7946 0000""}}", "https://www.example.com")
+            Assert.Null(oResponse.Headers("Access-Control-Allow-Origin"))
+        End Using
+        Using oResponse As HttpWebResponse = Http("OPTIONS", "/v1/sugarCRM/context", sOrigin:="https://www.example.com")
+            Assert.Null(oResponse.Headers("Access-Control-Allow-Origin"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnotherPathGoesToTheCrmAndFailsAsBadGatewayWhenItCannotBeReached()
+        Dim oError As WebException = Assert.Throws(Of WebException)(Sub() Http("GET", "/v1/other/page").Dispose())
+        Assert.Equal(HttpStatusCode.BadGateway, CType(oError.Response, HttpWebResponse).StatusCode)
     End Sub
 End Class

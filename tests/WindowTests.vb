@@ -93,4 +93,14 @@ Public Class WindowTests
         Assert.True(Ui(Function() Find(Of UCClientUI.PresenceList3)(frm, "PresenceList3").Basic))
         Ui(Sub() xCombinedSettings.Value("Machine\Mode") = "CRM")
     End Sub
+
+    <Fact>
+    Public Sub PresenceDockedAsADesktopBarStaysRegisteredUntilRemoved()
+        Dim frm As frmPresence = Ui(Function() New frmPresence())
+        Ui(Sub() frm.AppBarSetPos())
+        Assert.True(frm.m_Created)
+        Ui(Sub() frm.AppBarMessage(CUInt(AppBarForm.AppBarMessages.Remove)))
+        Assert.False(frm.m_Created)
+        Ui(Sub() frm.Dispose())
+    End Sub
 End Class
