@@ -68,8 +68,10 @@ Module basConnect
 
         Dim bmp As Bitmap = GetBrandingImage("TrayIcon")
         If Not bmp Is Nothing Then gTrayMenu.MasterIcon = Icon.FromHandle(bmp.GetHicon())
-        If Not isHostedByCore Then gTrayMenu.PreviewCalls = IsTrue(GetSetting("User\Interface\Preview"))
-        If Not isHostedByCore Then gTrayMenu.SupportDtmf = IsTrue(xCapabilities.Value("Dtmf", "1"))
+        If Not isHostedByCore Then
+            gTrayMenu.PreviewCalls = IsTrue(GetSetting("User\Interface\Preview"))
+            gTrayMenu.SupportDtmf = IsTrue(xCapabilities.Value("Dtmf", "1"))
+        End If
         gTrayMenu.Initialize(gAppDisplayName, xValues, UCClientUI.UCClientUi.Device)
         Exit Sub
 
