@@ -13,11 +13,11 @@ Public Class frmCallHistory
     ' An error below is logged with this method's name, then Resume Next continues at the
     ' statement after the one that failed. The GoTo skips the handler on a normal run.
     On Error GoTo ErrorHandler
-    GoTo Finally_Exit
+    GoTo Start
 ErrorHandler:
     DealError(Err.Description & "  @  frmCallHistory.GetInstance")
     Resume Next
-Finally_Exit:
+Start:
 
     Static sForm As New frmCallHistory()
     Return sForm
@@ -25,11 +25,11 @@ Finally_Exit:
 
   Private Sub frmCallHistory_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
     On Error GoTo ErrorHandler
-    GoTo Finally_Exit
+    GoTo Start
 ErrorHandler:
     DealError(Err.Description & "  @  frmCallHistory.Load")
     Resume Next
-Finally_Exit:
+Start:
     ' Restored here and saved on FormClosed, so the window reopens where it was closed.
     RestoreLocation(Me)
     Translate(Me)
@@ -55,31 +55,31 @@ Finally_Exit:
 
   Public Sub Initialize(ByVal _Device As UCClient.Interfaces.IDeviceTelephony)
     On Error GoTo ErrorHandler
-    GoTo Finally_Exit
+    GoTo Start
 ErrorHandler:
     DealError(Err.Description & "  @  frmCallHistory.Initialize")
     Resume Next
-Finally_Exit:
+Start:
     History.Initialize(gDevice)
   End Sub
 
   Public Sub Initialize(ByVal _Filter As UCClient.dbFilter)
     On Error GoTo ErrorHandler
-    GoTo Finally_Exit
+    GoTo Start
 ErrorHandler:
     DealError(Err.Description & "  @  frmCallHistory.Initialize")
     Resume Next
-Finally_Exit:
+Start:
     History.Initialize("CONNECTION", _Filter)
   End Sub
 
   Private Sub frmCallHistory_FormClosed(sender As System.Object, e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
     On Error GoTo ErrorHandler
-    GoTo Finally_Exit
+    GoTo Start
 ErrorHandler:
     DealError(Err.Description & "  @  frmCallHistory.FormClosed")
     Resume Next
-Finally_Exit:
+Start:
     SaveLocation(Me)
   End Sub
 
@@ -88,11 +88,11 @@ Finally_Exit:
   ''' </summary>
   Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
     On Error GoTo ErrorHandler
-    GoTo Finally_Exit
+    GoTo Start
 ErrorHandler:
     DealError(Err.Description & "  @  frmCallHistory.btnCancel_Click")
     Resume Next
-Finally_Exit:
+Start:
     Me.Close()
   End Sub
 End Class

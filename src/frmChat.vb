@@ -15,11 +15,11 @@ Public Class frmChat
 
   Public Sub Initialize(ByVal xMessage As UCClient.dbPacket)
     On Error GoTo ErrorHandler
-    GoTo Finally_Exit
+    GoTo Start
 ErrorHandler:
     DealError(Err.Description & "  @  frmChat.Initialize")
     Resume Next
-Finally_Exit:
+Start:
     ' Layout is held until the chat control is set up and translated.
     Me.SuspendLayout()
     Chat.SendOnCtrlEnter = False
@@ -46,11 +46,11 @@ Finally_Exit:
 
   Private Sub frmChat_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
     On Error GoTo ErrorHandler
-    GoTo Finally_Exit
+    GoTo Start
 ErrorHandler:
     DealError(Err.Description & "  @  frmChat.Load")
     Resume Next
-Finally_Exit:
+Start:
     Translate(Me)
     Me.Text = QT("Chat", False, "", "")
     Dim bm = CType(libBranding.GetBrandingImage("TrayMenu_Messaging"), Bitmap)
@@ -59,11 +59,11 @@ Finally_Exit:
 
   Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
     On Error GoTo ErrorHandler
-    GoTo Finally_Exit
+    GoTo Start
 ErrorHandler:
     DealError(Err.Description & "  @  frmChat.btnCancel_Click")
     Resume Next
-Finally_Exit:
+Start:
     Me.Close()
   End Sub
 

@@ -11,11 +11,11 @@ Public Class frmMsgHistory
 
   Public Function GetInstance() As frmMsgHistory
     On Error GoTo ErrorHandler
-    GoTo Finally_Exit
+    GoTo Start
 ErrorHandler:
     DealError(Err.Description & "  @  frmMsgHistory.GetInstance")
     Resume Next
-Finally_Exit:
+Start:
 
     Static sForm As New frmMsgHistory()
     Return sForm
@@ -23,11 +23,11 @@ Finally_Exit:
 
   Private Sub frmMsgHistory_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
     On Error GoTo ErrorHandler
-    GoTo Finally_Exit
+    GoTo Start
 ErrorHandler:
     DealError(Err.Description & "  @  frmMsgHistory.Load")
     Resume Next
-Finally_Exit:
+Start:
     RestoreLocation(Me)
     Translate(Me)
     Me.Text = QT("Messaging", False, "", "")
@@ -40,11 +40,11 @@ Finally_Exit:
 
   Private Sub frmMsgHistory_FormClosed(sender As System.Object, e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
     On Error GoTo ErrorHandler
-    GoTo Finally_Exit
+    GoTo Start
 ErrorHandler:
     DealError(Err.Description & "  @  frmMsgHistory.FormClosed")
     Resume Next
-Finally_Exit:
+Start:
     ' Pairs with RestoreLocation in Load.
     SaveLocation(Me)
     History.Dispose()
@@ -52,22 +52,22 @@ Finally_Exit:
 
   Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
     On Error GoTo ErrorHandler
-    GoTo Finally_Exit
+    GoTo Start
 ErrorHandler:
     DealError(Err.Description & "  @  frmMsgHistory.btnCancel_Click")
     Resume Next
-Finally_Exit:
+Start:
     Me.Close()
   End Sub
 
   Private Delegate Sub Delegate_History_DoAction(ByVal sAction As String, ByVal xValues As UCClient.dbPacket)
   Private Sub History_DoAction3(ByVal sAction As String, ByVal xValues As UCClient.dbPacket) Handles History.DoAction
     On Error GoTo ErrorHandler
-    GoTo Finally_Exit
+    GoTo Start
 ErrorHandler:
     DealError(Err.Description & "  @  frmMsgHistory.History3_DoAction")
     Resume Next
-Finally_Exit:
+Start:
 
     ' The event may arrive off the UI thread. BeginInvoke reposts the same call to the UI thread
     ' without waiting for it.

@@ -31,25 +31,25 @@ Public Class frmPresence
     Function GetInstance() As frmPresence
         ' The GoTo skips the handler; on an error it logs and Resume Next continues at the
         ' statement after the failing one.
-        On Error GoTo Err_Renamed
-        GoTo Resume_Renamed
-Err_Renamed:
+        On Error GoTo ErrorHandler
+        GoTo Start
+ErrorHandler:
         DealError(Err.Description & "  @  frmPresence.GetInstance")
         Resume Next
-Resume_Renamed:
+Start:
         Static instance As frmPresence = (New frmPresence())
         Return instance
     End Function
 
     Private Sub frmPresence_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
-        On Error GoTo Err_Renamed
-        GoTo Resume_Renamed
+        On Error GoTo ErrorHandler
+        GoTo Start
 
-Err_Renamed:
+ErrorHandler:
         DealError(Err.Description & "  @  frmPresence.FormClosed")
         Resume Next
 
-Resume_Renamed:
+Start:
 
         ' SaveLocation runs after undocking, so it sees the form with Dock set to None.
         Me.Dock = DockStyle.None
@@ -69,14 +69,14 @@ Resume_Renamed:
     End Sub
 
     Public Sub FormLoad(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
-        On Error GoTo Err_Renamed
-        GoTo Resume_Renamed
+        On Error GoTo ErrorHandler
+        GoTo Start
 
-Err_Renamed:
+ErrorHandler:
         DealError(Err.Description & "  @  frmPresence.FormLoad")
         Resume Next
 
-Resume_Renamed:
+Start:
         RestoreLocation(Me)
         UCClientUI.UCClientUi.Translate(Me)
         Text = QT("Presence", False, "", "")
@@ -109,26 +109,26 @@ Resume_Renamed:
     End Sub
 
     Private Sub PresenceList_DoAction(sAction As String, xValues As UCClient.dbPacket) Handles PresenceList2.DoAction, PresenceList3.DoAction
-        On Error GoTo Err_Renamed
-        GoTo Resume_Renamed
+        On Error GoTo ErrorHandler
+        GoTo Start
 
-Err_Renamed:
+ErrorHandler:
         DealError(Err.Description & "  @  frmPresence.DoAction")
         Resume Next
 
-Resume_Renamed:
+Start:
         basConnect.DoAction(sAction, xValues)
     End Sub
 
     Private Sub frmPresence_VisibleChanged(sender As Object, e As EventArgs) Handles MyBase.VisibleChanged
-        On Error GoTo Err_Renamed
-        GoTo Resume_Renamed
+        On Error GoTo ErrorHandler
+        GoTo Start
 
-Err_Renamed:
+ErrorHandler:
         DealError(Err.Description & "  @  frmPresence.VisibleChanged")
         Resume Next
 
-Resume_Renamed:
+Start:
         ' Re-read on every show and hide; a missing setting gives "" and so turns Basic off.
         If OldStyling Then
             PresenceList2.Basic = (GetSetting(UCClientUI.UCClientUi.gDeviceMode & "\Mode", "") = "CLIENT")
