@@ -179,9 +179,9 @@ ErrorHandler:
 
                 If Right(sData, 1) = ")" Then sData = Left(sData, Len(sData) - 1)
                 If sData.Contains("|") Then
-                    Dim ttt() As String = Split(sData, "|", 2)
-                    frmAB.txtWho.Text = ttt(0)
-                    If ttt.Length > 1 Then frmAB.SetSource(ttt(1))
+                    Dim sParts() As String = Split(sData, "|", 2)
+                    frmAB.txtWho.Text = sParts(0)
+                    If sParts.Length > 1 Then frmAB.SetSource(sParts(1))
                 Else
                     frmAB.txtWho.Text = sData
                 End If
@@ -496,7 +496,7 @@ ErrorHandler:
         ElseIf (InStr(sReq, "/gointegrator/", vbTextCompare) > 0 Or InStr(sReq, "/Photos/", vbTextCompare) > 0) Then
             lResource = ProcessHttpGet(sReq, Request)
         ElseIf InStr(sReq, "v1/sugarCRM", vbTextCompare) = 0 Then
-            lResource = ProcessHttpRequest2(sReq, Request, Response)
+            lResource = ProxyHttpRequest(sReq, Request, Response)
         ElseIf Request.HasEntityBody Then
             ' We only respond to post contents for this single known Url
             Console.WriteLine("Post: " & sReq)
@@ -540,22 +540,22 @@ ErrorHandler:
         Resume Next
     End Sub
 
-    Public Function ProcessHttpRequest2(sReq As String, Request As HttpListenerRequest, Response As HttpListenerResponse) As Byte()
-        Dim request2 As HttpWebRequest = WebRequest.Create("https://crm-trial.example" & Request.Url.PathAndQuery.ToString())
+    Public Function ProxyHttpRequest(sReq As String, Request As HttpListenerRequest, Response As HttpListenerResponse) As Byte()
+        Dim crmRequest As HttpWebRequest = WebRequest.Create("https://crm-trial.example" & Request.Url.PathAndQuery.ToString())
         Dim httpResponse As HttpWebResponse = Nothing
         Dim responseStream As Stream = Nothing
-        ProcessHttpRequest2 = Nothing
+        ProxyHttpRequest = Nothing
 
         Try
             ' Copy the request itself
-            request2.Method = Request.HttpMethod
+            crmRequest.Method = Request.HttpMethod
 
             ' Copy all headers from client request to server request
             For Each key In Request.Headers.AllKeys
                 If key = "Content-Length" Then Continue For
 
                 Try
-                    request2.Headers.Add(key, Request.Headers(key))
+                    crmRequest.Headers.Add(key, Request.Headers(key))
                 Catch
                     ' Ignore error
                 End Try
@@ -563,11 +563,11 @@ ErrorHandler:
 
             ' If needed, copy the request body too
             If (Request.HasEntityBody) Then
-                Using oRequestStream As Stream = request2.GetRequestStream() : Request.InputStream.CopyTo(oRequestStream) : End Using
+                Using oRequestStream As Stream = crmRequest.GetRequestStream() : Request.InputStream.CopyTo(oRequestStream) : End Using
             End If
 
             ' Put the response back to the client
-            httpResponse = request2.GetResponse()
+            httpResponse = crmRequest.GetResponse()
 
             For Each key In httpResponse.Headers.AllKeys
                 If key = "Content-Length" Then Continue For
@@ -600,13 +600,13 @@ ErrorHandler:
                 responseStream = httpResponse.GetResponseStream()
             End If
         Catch ex As Exception
-            DealError(ex.Message & "  @  ProcessHttpRequest2")
+            DealError(ex.Message & "  @  ProxyHttpRequest")
         End Try
 
         Try
             If responseStream Is Nothing Then
                 Response.StatusCode = HttpStatusCode.BadGateway
-                ProcessHttpRequest2 = New Byte() {}
+                ProxyHttpRequest = New Byte() {}
                 Exit Function
             End If
 
@@ -614,7 +614,7 @@ ErrorHandler:
             ' ex: Content-Type: text/html; charset=utf-8
             Dim defaultEncoding = Encoding.GetEncoding(0)
             Dim reader As BinaryReader = New BinaryReader(responseStream)
-            ProcessHttpRequest2 = reader.ReadBytes(10000000)
+            ProxyHttpRequest = reader.ReadBytes(10000000)
             reader.Close()
             responseStream.Close()
             httpResponse.Close()
@@ -814,11 +814,11 @@ ErrorHandler:
                     If oResult IsNot Nothing Then
                         If oResult.Success Then
                             For Each xMsg As dbPacket In oResult.Entities
-                                Dim sWeb2 As String = xMsg.Value("Url")
-                                Dim sAction2 As String = "{ ""property"": ""launchInBrowser"", ""title"": ""Show web site"", ""type"": ""link"", ""iconClass"": ""externallink"", ""url"": """ & sWeb2 & """ }"
+                                Dim sUrl As String = xMsg.Value("Url")
+                                Dim sAction2 As String = "{ ""property"": ""launchInBrowser"", ""title"": ""Show web site"", ""type"": ""link"", ""iconClass"": ""externallink"", ""url"": """ & sUrl & """ }"
 
                                 sResponse &= "{""title"":""<img src='https://localhost.phonevendor.example:21049/v1/sugarCRM/images/Cs'/> <b>" & SafeText(xMsg.Value("Subject")) & "</b>"",""titleMultiline"":true,""titlePopup"":""" & SafeText(xMsg.Value("Subject")) & " (" & SafeText(sRoot) & ")" & """,""date"":""" & Format(CDate(xMsg.Value("Sent")), "yyyy-MM-ddTHH:mm:ss.000Z") & """, "
-                                sResponse &= """snippet"": """ & SafeText(Left(xMsg.Value("Body"), 100)) & """, ""url"": """ & sWeb2 & """, ""actions"": [ "
+                                sResponse &= """snippet"": """ & SafeText(Left(xMsg.Value("Body"), 100)) & """, ""url"": """ & sUrl & """, ""actions"": [ "
                                 sResponse &= sAction2
                                 sResponse &= "], ""type"": ""GoIntegrator"", ""id"": """ & SafeText(xMsg.Id) & """ }, "
                             Next
@@ -849,13 +849,13 @@ ErrorHandler:
                 If oResult IsNot Nothing Then
                     If oResult.Success Then
                         sResponse = "{ "
-                        Dim e As String = """emails"":[ "
-                        Dim n As String = " ],""names"":[ "
+                        Dim sEmails As String = """emails"":[ "
+                        Dim sNames As String = " ],""names"":[ "
                         For Each xContact In oResult.Entities
-                            e &= """" & SafeText(xContact("Email")) & ""","
-                            n &= """" & DisplayName(xContact) & ""","
+                            sEmails &= """" & SafeText(xContact("Email")) & ""","
+                            sNames &= """" & DisplayName(xContact) & ""","
                         Next
-                        sResponse &= Left(e, Len(e) - 1) & Left(n, Len(n) - 1) & " ]}"
+                        sResponse &= Left(sEmails, Len(sEmails) - 1) & Left(sNames, Len(sNames) - 1) & " ]}"
                     End If
                 End If
             End If
@@ -906,7 +906,7 @@ ErrorHandler:
 
         If xEvent Is Nothing Then xEvent = New dbPacket
 
-        Dim sKey As String, sKey2 As String, sValue As String, hPos As Integer, sIndex As String = ""
+        Dim sKey As String, sBaseKey As String, sValue As String, hPos As Integer, sIndex As String = ""
         Dim nCount As Integer
 
         Do While Len(sText) > 0
@@ -930,11 +930,11 @@ ErrorHandler:
                 If Left$(sText, 4) = " }, " Then sText = Mid$(sText, 5)
 
                 nCount = 1
-                sKey2 = sKey
+                sBaseKey = sKey
                 Do While nCount <= 10 'loop adding unique item to array
                     If Not xEvent.HasSubPacket(sParent & "\" & sKey) Then Exit Do
                     nCount = nCount + 1
-                    sKey = sKey2 & CStr(nCount)
+                    sKey = sBaseKey & CStr(nCount)
                 Loop
                 xEvent.SubPacket(sParent & "\" & sKey, True) = New dbPacket
                 Call Delete_ParseJson(sValue, sParent & "\" & sKey, xEvent)
@@ -955,22 +955,22 @@ ErrorHandler:
                 sValue = Trim(Mid$(sValue, 2, Len(sValue) - 2))
 
                 Dim nIndex As Integer = 1
-                Dim sValue2 As String = ""
+                Dim sItem As String = ""
                 Dim sFind As String = Left$(sValue, 1)
-                Dim sFind2 As String = IIf(sFind = "{", "}", Chr(34))
+                Dim sFindEnd As String = IIf(sFind = "{", "}", Chr(34))
                 Do While Len(sValue) > 0 And nIndex <= 500
                     If Left$(sValue, 1) = sFind Then
                         nCount = nCount + 1
                         If sFind = Chr(34) Then sFind = "###" 'use a char that wont be found
-                    ElseIf Left$(sValue, 1) = sFind2 Then
+                    ElseIf Left$(sValue, 1) = sFindEnd Then
                         nCount = nCount - 1
                     End If
 
-                    sValue2 &= Left$(sValue, 1) 'move char to check into out var
+                    sItem &= Left$(sValue, 1) 'move char to check into out var
                     sValue = Mid$(sValue, 2) 'and remove the check char from the input
                     If nCount = 0 Then
-                        Call Delete_ParseJson(sValue2, sParent & "\" & sKey & nIndex, xEvent)
-                        sValue2 = ""
+                        Call Delete_ParseJson(sItem, sParent & "\" & sKey & nIndex, xEvent)
+                        sItem = ""
                         If Left$(sValue, 1) = "," Then sValue = Mid$(sValue, 2)
                         If sFind = "###" Then sFind = Chr(34) 'the next element opens with a quote again
                         nIndex = nIndex + 1

@@ -37,7 +37,7 @@ ehFunctionFail:
     ''' <summary>
     ''' Handles FormClosing, so the location is saved while the window still has its final size.
     ''' </summary>
-    Private Sub frmAB_FormClosed(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub frmAB_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
         On Error GoTo ehFunctionFail
         ' Save our window state and size
         basConnect.SaveLocation(Me)
@@ -45,7 +45,7 @@ ehFunctionFail:
         Exit Sub
 
 ehFunctionFail:
-        DealError(Err.Description & "  @  frmAB.FormClosed")
+        DealError(Err.Description & "  @  frmAB.FormClosing")
         Resume Next
     End Sub
 

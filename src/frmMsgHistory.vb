@@ -61,18 +61,18 @@ Start:
   End Sub
 
   Private Delegate Sub Delegate_History_DoAction(ByVal sAction As String, ByVal xValues As UCClient.dbPacket)
-  Private Sub History_DoAction3(ByVal sAction As String, ByVal xValues As UCClient.dbPacket) Handles History.DoAction
+  Private Sub History_DoAction(ByVal sAction As String, ByVal xValues As UCClient.dbPacket) Handles History.DoAction
     On Error GoTo ErrorHandler
     GoTo Start
 ErrorHandler:
-    DealError(Err.Description & "  @  frmMsgHistory.History3_DoAction")
+    DealError(Err.Description & "  @  frmMsgHistory.History_DoAction")
     Resume Next
 Start:
 
     ' The event may arrive off the UI thread. BeginInvoke reposts the same call to the UI thread
     ' without waiting for it.
     If Me.InvokeRequired Then
-      BeginInvoke(New Delegate_History_DoAction(AddressOf History_DoAction3), New Object() {sAction, xValues})
+      BeginInvoke(New Delegate_History_DoAction(AddressOf History_DoAction), New Object() {sAction, xValues})
     Else
       ' Every action opens a new chat, whatever sAction says.
       Dim frm As New frmChat

@@ -224,7 +224,7 @@ oops:
         Common.DealError(Err.Description & "  @  frmPhone.CtlVolumeMic_ExpandedChanged")
         Resume Next
     End Sub
-    Private Sub CtlVolumeMic_VolumeChanged(ByVal sMode As String, ByVal iNewVolume As Integer) Handles CtlVolumeMic.VolumeChanged, CtlVolumeSpk.VolumeChanged
+    Private Sub CtlVolume_VolumeChanged(ByVal sMode As String, ByVal iNewVolume As Integer) Handles CtlVolumeMic.VolumeChanged, CtlVolumeSpk.VolumeChanged
         On Error GoTo oops
         ' With no device, volume changes stay in the UI only.
         If gDevice Is Nothing Then Exit Sub
@@ -236,7 +236,7 @@ oops:
 
         Exit Sub
 oops:
-        Common.DealError(Err.Description & "  @  frmPhone.CtlVolume_ExpandedChanged")
+        Common.DealError(Err.Description & "  @  frmPhone.CtlVolume_VolumeChanged")
         Resume Next
     End Sub
 
