@@ -86,13 +86,7 @@ NewError:
 
             Case True
 
-                If m.Msg = &H111 Then ' WM_COMMAND
-
-                    If ((CUInt(CInt(m.WParam)) >> 16) And &HFFFFUL) = &H1800UL Then
-                        Dim commandId As Integer = CInt(CUInt(CInt(m.WParam)) And &HFFFFUL)
-                    End If
-
-                ElseIf m.Msg = Win32.WM_SYSCOMMAND Then
+                If m.Msg = Win32.WM_SYSCOMMAND Then
 
                     Dim dwStyle As UInteger = CUInt(Win32.GetWindowLong(CInt(Handle), Win32.GWL_STYLE))
 
@@ -127,7 +121,7 @@ NewError:
                                 m_Maximized = False
 
                                 ' Remove the Desktop Bar
-                                AppBarMessage(CUInt(AppBarMessages.Remove))
+                                AppBarMessage(AppBarMessages.Remove)
 
                                 ' Reset
                                 m_Created = False
@@ -163,7 +157,7 @@ NewError:
                                 m_Maximized = False
 
                                 ' Remove the Desktop Bar
-                                AppBarMessage(CUInt(AppBarMessages.Remove))
+                                AppBarMessage(AppBarMessages.Remove)
                                 Win32.SetWindowPos(CInt(Handle), 0, m_PreviousLoc.X, m_PreviousLoc.Y, m_PreviousSize.Width, m_PreviousSize.Height, 4) ' SWP_NOZORDER
 
                                 ' Reset
@@ -316,7 +310,7 @@ AppBarSetError:
             .uCallbackMessage = m_Callback
             Win32.SHAppBarMessage(msg, ABD)
         End With
-        If msg = CUInt(AppBarMessages.Remove) Then m_Created = False
+        If msg = AppBarMessages.Remove Then m_Created = False
         Exit Sub
 
 AppBarMessageError:

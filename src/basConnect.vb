@@ -313,8 +313,6 @@ ErrorHandler:
         If Not gfrmPhone.Visible Then
             gfrmPhone.Show()
         End If
-        Dim icon As Icon = gTrayMenu.MasterIcon
-        Dim bmp As Bitmap = gTrayMenu.TrayIcon.Icon.ToBitmap
         Dim rect As Rectangle = Screen.GetWorkingArea(gfrmPhone.Location)
         gfrmPhone.TopMost = True
         If InStr(Command(), "-topmost", vbTextCompare) = 0 Then gfrmPhone.TopMost = False
@@ -392,8 +390,6 @@ ErrorHandler:
                 My.Settings.SizePresence = frm.Size
             Case "FRMPHONE"
                 My.Settings.LocationPhone = frm.Location
-            Case Else
-                frm = frm
         End Select
         My.Settings.Save()
 
@@ -490,9 +486,9 @@ ErrorHandler:
             Response.Redirect("https://localhost.phonevendor.example:21049/mobile/")
         ElseIf UCase(Left$(sReq, 5)) = "/ZOHO" Then
             ' <application name="TestApp" version="1.0" description="Sample API Integration for Sample Application" url="http://localhost:8888/sampleapi/integration.html" first-title="Chats" second-title="Contacts">
-            If RouteResponseToDevice(Request) Then Response.StatusCode = "200" Else Response.StatusCode = "404"
+            If RouteResponseToDevice(Request) Then Response.StatusCode = HttpStatusCode.OK Else Response.StatusCode = HttpStatusCode.NotFound
         ElseIf InStr(sReq, "/cache.manifest", vbTextCompare) > 0 Then
-            Response.StatusCode = "404"
+            Response.StatusCode = HttpStatusCode.NotFound
         ElseIf (InStr(sReq, "/gointegrator/", vbTextCompare) > 0 Or InStr(sReq, "/Photos/", vbTextCompare) > 0) Then
             lResource = ProcessHttpGet(sReq, Request)
         ElseIf InStr(sReq, "v1/sugarCRM", vbTextCompare) = 0 Then
@@ -610,16 +606,12 @@ ErrorHandler:
                 Exit Function
             End If
 
-            ' The response of the web server may have a Content-Type header that tells us what is the string encoding
-            ' ex: Content-Type: text/html; charset=utf-8
-            Dim defaultEncoding = Encoding.GetEncoding(0)
             Dim reader As BinaryReader = New BinaryReader(responseStream)
             ProxyHttpRequest = reader.ReadBytes(10000000)
             reader.Close()
             responseStream.Close()
             httpResponse.Close()
-        Catch ex As Exception
-            ex = ex
+        Catch
         End Try
     End Function
 
@@ -987,7 +979,6 @@ ErrorHandler:
                 If xEvent.HasValue(sParent & "\" & sKey & sIndex) Then sIndex = IIf(Val(sIndex) = 0, "2", Val(sIndex) + 1 & "")
                 xEvent.Value(sParent & "\" & sKey & sIndex) = sValue
             End If
-            hPos = hPos
         Loop
 
         Exit Sub

@@ -34,7 +34,7 @@ Start:
     RestoreLocation(Me)
     Translate(Me)
     Me.Text = QT("Call History", False, "", "")
-    Dim bm = CType(libBranding.GetBrandingImage("TrayMenu_CallHistory2"), Bitmap)
+    Dim bm = libBranding.GetBrandingImage("TrayMenu_CallHistory2")
     If bm IsNot Nothing Then Me.FormIcon = bm
 
     History.NavigationVisible = IsFalse(libBranding.GetBrandingInteger("PbxCallHistory", 0))

@@ -53,7 +53,7 @@ ErrorHandler:
 Start:
     Translate(Me)
     Me.Text = QT("Chat", False, "", "")
-    Dim bm = CType(libBranding.GetBrandingImage("TrayMenu_Messaging"), Bitmap)
+    Dim bm = libBranding.GetBrandingImage("TrayMenu_Messaging")
     If bm IsNot Nothing Then Me.FormIcon = bm
   End Sub
 

@@ -31,7 +31,7 @@ Start:
     RestoreLocation(Me)
     Translate(Me)
     Me.Text = QT("Messaging", False, "", "")
-    Dim bm = CType(libBranding.GetBrandingImage("TrayMenu_Messaging"), Bitmap)
+    Dim bm = libBranding.GetBrandingImage("TrayMenu_Messaging")
     If bm IsNot Nothing Then Me.FormIcon = bm
 
     Translate(Me)

@@ -62,7 +62,7 @@ oops:
 
         Dim pkt As dbPacket = Nothing
 
-        If Not (gDevice Is Nothing) Then pkt = CType(gDevice.GetProperty("Capabilities"), dbPacket)
+        If Not (gDevice Is Nothing) Then pkt = gDevice.GetProperty("Capabilities")
         ' With no device or no capabilities, an empty packet gives the lookups below something to
         ' read.
         If (pkt Is Nothing) Then pkt = New dbPacket
@@ -238,12 +238,6 @@ oops:
 oops:
         Common.DealError(Err.Description & "  @  frmPhone.CtlVolume_VolumeChanged")
         Resume Next
-    End Sub
-
-    Private Sub CtlVolumeMic_ExpandedChanged(bExpanded As Boolean) Handles CtlVolumeMic.ExpandedChanged
-    End Sub
-
-    Private Sub CtlVolumeSpk_ExpandedChanged(bExpanded As Boolean) Handles CtlVolumeSpk.ExpandedChanged
     End Sub
 
     <DllImport("dwmapi.dll", PreserveSig:=False)> _

@@ -111,12 +111,8 @@ EH:
 
         StartVersionCheck()
 
-        Dim bmpSplash As Bitmap = GetBrandingImage("Splash")
-
         If xMachineSettings.HasSubPacket("Devices") = False And xUserSettings.HasSubPacket("Devices") = False Then
             ' 1st time run
-
-            Dim bmpBlank As System.Drawing.Bitmap = UCClientUI.Resources.GetPicture("Blank1")
 
             ' This way we can hide built in devices
             If UCase(GetBrandingText("Device")) = "DEVNONE" Then
