@@ -24,9 +24,9 @@ Start:
     Me.SuspendLayout()
     Chat.SendOnCtrlEnter = False
     If xMessage IsNot Nothing Then
-      ThreadId = CStr(xMessage.Value("Id", Nothing))
-      Destination = CStr(xMessage.Value("Destination", Nothing))
-      DestinationName = CStr(xMessage.Value("DestinationName", Nothing))
+      ThreadId = xMessage.Value("Id", Nothing)
+      Destination = xMessage.Value("Destination", Nothing)
+      DestinationName = xMessage.Value("DestinationName", Nothing)
     End If
     ' A known thread Id reopens that conversation. Without one, a new chat is started to
     ' Destination. A missing Id reads as length 0.

@@ -66,8 +66,8 @@ oops:
         ' With no device or no capabilities, an empty packet gives the lookups below something to
         ' read.
         If (pkt Is Nothing) Then pkt = New dbPacket
-        CtlVolumeMic.Visible = IsTrue(CStr(pkt.Value("Volume", Nothing)))
-        CtlVolumeSpk.Visible = IsTrue(CStr(pkt.Value("Volume", Nothing)))
+        CtlVolumeMic.Visible = IsTrue(pkt.Value("Volume", Nothing))
+        CtlVolumeSpk.Visible = IsTrue(pkt.Value("Volume", Nothing))
 
         ' The mode strings must match the "MIC" test in the volume handler. Any other mode is sent
         ' as speaker volume.
